@@ -168,6 +168,7 @@ Module Functions
         iParameter = oParam.Length
 
         Dim strText As String = ""
+        Dim iTextParameter As Integer = 0
         ' Arguments "Cut 10 20 Hello World" give macro CutWizardDT.Cut with parameters {10, 20,
         ' "Hello World"}.
         For Each arg In My.Application.CommandLineArgs
@@ -176,10 +177,10 @@ Module Functions
             If String.IsNullOrEmpty(sMacroName) Then
                 sMacroName = "CutWizardDT." + arg
             ElseIf Not String.IsNullOrEmpty(arg) Then
-                ' A new slot is added only when slot 0 already holds a value and no text has been
-                ' collected yet, so each number gets its own slot while all later words are joined
+                ' A new slot is added when slot 0 already holds a value and the argument is a number
+                ' or the first word, so each number gets its own slot while all words are joined
                 ' into the one text slot.
-                If oParam(0) IsNot Nothing AndAlso String.IsNullOrEmpty(strText) Then
+                If oParam(0) IsNot Nothing AndAlso (String.IsNullOrEmpty(strText) Or IsNumeric(arg)) Then
                     'Weiteren Eintrag
                     iParameter = oParam.Length
                     ReDim Preserve oParam(iParameter)
@@ -192,10 +193,11 @@ Module Functions
                 Else
                     If String.IsNullOrEmpty(strText) Then
                         strText = arg.ToString
+                        iTextParameter = iParameter - 1
                     Else
                         strText = strText + " " + arg.ToString
                     End If
-                    oParam(iParameter - 1) = strText
+                    oParam(iTextParameter) = strText
                 End If
             End If
         Next

@@ -34,6 +34,8 @@ Public Class OpenCorelTests
         Dim oResult = Run("CorelDRAW Graphics Suite 2023", {"CorelDRAW.Application.24"}, "Cut", "10", "20", "Hello", "World")
         Assert.Equal("CorelDRAW.Application.24: CutWizard CutWizardDT.Cut(10, 20, ""Hello World"")", oResult.Output)
         Assert.Equal(0, oResult.ExitCode)
+        Assert.Equal("CorelDRAW.Application.24: CutWizard CutWizardDT.Cut(""Hello World"", 10, 20)",
+                     Run("CorelDRAW Graphics Suite 2023", {"CorelDRAW.Application.24"}, "Cut", "Hello", "10", "World", "20").Output)
     End Sub
 
     <Fact>
