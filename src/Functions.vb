@@ -152,7 +152,7 @@ Module Functions
             ' this succeeded.
             oCorelApp = CreateObject(sAppName)
         Catch ex As Exception
-            MsgBox("Fehler bei Verbindung zu Corel VGCore: " + ex.Message.ToString)
+            MsgBox("Fehler bei Verbindung zu Corel VGCore: " + ex.Message)
             Exit Sub
         End Try
 
@@ -192,10 +192,10 @@ Module Functions
                     oParam(iParameter - 1) = CLng(arg)
                 Else
                     If String.IsNullOrEmpty(strText) Then
-                        strText = arg.ToString
+                        strText = arg
                         iTextParameter = iParameter - 1
                     Else
-                        strText = strText + " " + arg.ToString
+                        strText = strText + " " + arg
                     End If
                     oParam(iTextParameter) = strText
                 End If
@@ -217,7 +217,7 @@ Module Functions
                 oCorelApp.GMSManager.RunMacro("CutWizard", sMacroName)
             End If
         Catch ex As Exception
-            MsgBox("Fehler bei Makroaufruf: " + ex.Message.ToString)
+            MsgBox("Fehler bei Makroaufruf: " + ex.Message)
         End Try
 
     End Sub
