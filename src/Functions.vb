@@ -165,8 +165,6 @@ Module Functions
         Dim oParam() As Object
         ReDim oParam(0)
 
-        iParameter = oParam.Length
-
         Dim strText As String = ""
         Dim iTextParameter As Integer = 0
         ' Arguments "Cut 10 20 Hello World" give macro CutWizardDT.Cut with parameters {10, 20,
